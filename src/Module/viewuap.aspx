@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeFile="viewuap.aspx.vb" Inherits="viewuap" ViewStateEncryptionMode="Always" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="viewuap.aspx.vb" Inherits="viewuap" ViewStateEncryptionMode="Always" %>
 
 <%@ Register Assembly="HtmlSanitizer" Namespace="Html" TagPrefix="HtmlSanitizer" %>
 <%@ Register Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" TagPrefix="telerik" %>
