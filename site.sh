@@ -36,7 +36,7 @@ SQL
 
 stop() {
   for f in obj/nginx.pid obj/fastcgi.pid obj/postgres.pid; do
-    [ -f $f ] && kill "$(cat $f)" 2>/dev/null; rm -f $f
+    [ -f $f ] && { kill "$(cat $f)" 2>/dev/null || true; }; rm -f $f
   done
 }
 

@@ -99,7 +99,9 @@ Public Class ViewUapTests
             .RedirectStandardOutput = True, .UseShellExecute = False}
         Using browser = Process.Start(info)
             Assert.Matches("<iframe id=""popup""[^>]*height: \d+px", browser.StandardOutput.ReadToEnd())
+            browser.WaitForExit()
         End Using
+        IO.Directory.Delete(profile, True)
     End Sub
 
     <Fact>
