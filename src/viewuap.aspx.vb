@@ -32,12 +32,10 @@ Partial Class viewuap
 
     Sub QuerySystemWideUAP()
 
-        Dim UAPText As String = ""
-        Dim dt As New DataTable
-        dt = Passwordstate.SystemSetting.QueryUserAcceptancePolicy()
+        Dim dt As DataTable = Passwordstate.SystemSetting.QueryUserAcceptancePolicy()
 
         If dt.Rows.Count = 0 Then
-            HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & System.Reflection.MethodBase.GetCurrentMethod().Name.ToString()
+            HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & System.Reflection.MethodBase.GetCurrentMethod().Name
             ' Passing False keeps the response running, so dt is still disposed and Page_Load
             ' still sets the title and buttons after this.
             Response.Redirect("/error/recordnotfound.aspx", False)
