@@ -41,10 +41,10 @@ Partial Class viewuap
             Response.Redirect("/error/recordnotfound.aspx", False)
         Else
             For Each dr As DataRow In dt.Rows
-                Dim ff As New Ganss.XSS.HtmlSanitizer
+                Dim sanitizer As New Ganss.Xss.HtmlSanitizer
                 ' Each row overwrites the label, so with several rows only the last policy is
                 ' shown.
-                UserAcceptancePolicy.Text = ff.Sanitize(dr("UserAcceptancePolicy").ToString, "", Nothing)
+                UserAcceptancePolicy.Text = sanitizer.Sanitize(dr("UserAcceptancePolicy").ToString, "", Nothing)
             Next
         End If
         dt.Dispose()
