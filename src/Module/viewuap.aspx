@@ -1,6 +1,6 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="viewuap.aspx.vb" Inherits="viewuap" ViewStateEncryptionMode="Always" %>
 
-<%@ Register Assembly="HtmlSanitizer" Namespace="Html" TagPrefix="HtmlSanitizer" %>
+<%@ Register Assembly="HtmlSanitizer" Namespace="Ganss.Xss" TagPrefix="HtmlSanitizer" %>
 <%@ Register Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" TagPrefix="telerik" %>
 
 
